@@ -44,7 +44,7 @@ Public Class _Categories
     End Sub
 
     Private Sub btnRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRefresh.Click
-        Cache.Remove("dvCategories")
+        Cache.Remove(CategoriesCacheKey())
         BindCategoriesGrid()
     End Sub
 
@@ -150,7 +150,7 @@ Public Class _Categories
         Try
             myConnection.Open()
             myCommand.ExecuteNonQuery()
-            Cache.Remove("dvCategories")
+            Cache.Remove(CategoriesCacheKey())
             BindCategoriesGrid()
             strMsg = "Category successfully deleted from the database."
             pnlForm.Visible = False
@@ -163,9 +163,14 @@ Public Class _Categories
         End Try
     End Sub
 
+    ' Cache key for the categories dataview of the current user's company
+    Private Function CategoriesCacheKey() As String
+        Return "dvCategories" & Convert.ToString(Session("UIDuserCO"))
+    End Function
+
     Private Sub GetDataSource()
-        If Not IsNothing(Cache("dvCategories")) Then
-            dvCategories = CType(Cache("dvCategories"), DataView)
+        If Not IsNothing(Cache(CategoriesCacheKey())) Then
+            dvCategories = CType(Cache(CategoriesCacheKey()), DataView)
 
             'Create the parent dropdown:  
             lstCategories.Items.Clear()
@@ -176,7 +181,7 @@ Public Class _Categories
 
         Else
             dvCategories = CreateDataSet.Tables(0).DefaultView
-            Cache("dvCategories") = dvCategories
+            Cache(CategoriesCacheKey()) = dvCategories
         End If
         dvCategories.Sort = htmlHiddenSortExpression.Value
     End Sub
@@ -219,7 +224,7 @@ Public Class _Categories
         Try
             myConnection.Open()
             myCommand.ExecuteNonQuery()
-            Cache.Remove("dvCategories")
+            Cache.Remove(CategoriesCacheKey())
             BindCategoriesGrid()
             strMsg = "Category successfully saved to the database."
             pnlForm.Visible = False
@@ -233,7 +238,7 @@ Public Class _Categories
     End Sub
 
     Public Sub btnUploadButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnUploadButton.Click
-        Dim strFilePath As String = "c:\InetPub\wwwroot\myinventory\Uploads\"
+        Dim strFilePath As String = Server.MapPath("~/uploads") & "\"
         ' check for directory & create if not
 
         If Not (My.Computer.FileSystem.DirectoryExists(strFilePath)) Then
@@ -245,7 +250,7 @@ Public Class _Categories
         If Not (My.Computer.FileSystem.DirectoryExists(strFilePath)) Then
             My.Computer.FileSystem.CreateDirectory(strFilePath)
         End If
-        strFilePath = strFilePath & "Categories\"
+        strFilePath = strFilePath & "categories\"
         ' check for directory & create if not
         If Not (My.Computer.FileSystem.DirectoryExists(strFilePath)) Then
             My.Computer.FileSystem.CreateDirectory(strFilePath)
@@ -260,7 +265,7 @@ Public Class _Categories
                 Exit Sub
             End If
 
-            strFilePath = strFilePath & fileName
+            strFilePath = strFilePath & fileName.ToLower
             FileUpload1.SaveAs(strFilePath)
 
             Dim strImagePath As String = "uploads/" & Session("sUserName").ToString.ToLower & "/Categories/" & fileName

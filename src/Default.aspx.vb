@@ -17,4 +17,10 @@ Partial Public Class _Default
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
     End Sub
+
+    ' Checks the sign-in against the credentials of Web.config
+    Protected Sub LoginUser_Authenticate(ByVal sender As Object, ByVal e As AuthenticateEventArgs)
+        Dim loginUser As Login = CType(sender, Login)
+        e.Authenticated = FormsAuthentication.Authenticate(loginUser.UserName, loginUser.Password)
+    End Sub
 End Class

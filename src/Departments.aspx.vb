@@ -122,7 +122,7 @@ Partial Public Class _Departments
 
     'This routine generate a dataset
     Private Function CreateDataSet() As Data.DataSet
-        ' get a dataset from the database and dump it into the dropdownlist department selection
+        ' get a dataset of the company's departments from the database
         ' Lets build our query using a secure parameter to only retrieve records assigned to the current logged on user.
         Dim strSQL As String = "SELECT * FROM Departments WHERE CompanyID = @CompanyID"
         ' Create the objects needed to execute the SQL Select Statement
@@ -134,27 +134,13 @@ Partial Public Class _Departments
         Dim objDataAdapter As New SqlDataAdapter(objCommand)
         ' Create a new dataset and fill it from the data adapter
         Dim dsSelection As New Data.DataSet
-        ' The parent dropdown below is rebuilt only when GetDataSource misses the cache and calls
-        ' this.
         objDataAdapter.Fill(dsSelection)
-        ' Fill in the dropdownlist with the data in our dataset and add the root department
-        lstDepartments.Items.Clear()
-        ' Root sits at position 0, so a parent number of 0 means a top-level department.
-        lstDepartments.Items.Insert(0, "Root")
-
-        For Each table As DataTable In dsSelection.Tables
-            For Each row As DataRow In table.Rows
-                ' Each name goes in at the position equal to its ID, so Selection_Change can store
-                ' the selected position as the parent ID.
-                lstDepartments.Items.Insert(CInt(row("ID")), CStr(row("DepartmentName")))
-            Next
-        Next
         ' Return the DataSet
         CreateDataSet = dsSelection
     End Function
     ' This routine runs when there is a change in the selection of the Departments dropdownlist
     Public Sub Selection_Change(sender As Object, e As EventArgs)
-        txtParent.Text = lstDepartments.SelectedIndex.ToString
+        txtParent.Text = lstDepartments.SelectedValue
     End Sub
 
     ' Delete a Department from the database
@@ -215,6 +201,14 @@ Partial Public Class _Departments
 
         ' Set the sort column and sort order
         dvDepartments.Sort = htmlHiddenSortExpression.Value
+        ' Fill in the dropdownlist with the departments and add the root department
+        lstDepartments.Items.Clear()
+        ' Root carries the value 0, so a parent number of 0 means a top-level department.
+        lstDepartments.Items.Insert(0, New ListItem("Root", "0"))
+        For Each row As DataRow In dvDepartments.Table.Rows
+            ' Each item carries its department's ID, which Selection_Change stores as the parent ID.
+            lstDepartments.Items.Add(New ListItem(CStr(row("DepartmentName")), row("ID").ToString))
+        Next
 
     End Sub
 

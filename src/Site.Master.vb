@@ -22,13 +22,6 @@ Public Class Site
     ''' each of them.
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        'SET THE TITLE
-        If IsNothing(Session.Item("sUserCOname")) Then
-            MyTitle.Text = "MyInventory"
-        Else
-            MyTitle.Text = "MyInventory :: " & Session.Item("sUserCOname").ToString
-        End If
-
         Dim strUri As String = ""
         Dim sUserID As String = ""
         Dim sUserName As String = ""
@@ -75,6 +68,13 @@ Public Class Site
             Session.Item("UIDuserCO") = Nothing
             Session.Item("sUserCOname") = Nothing
             Session.Item("sAccessLevel") = Nothing
+        End If
+
+        'SET THE TITLE
+        If IsNothing(Session.Item("sUserCOname")) Then
+            MyTitle.Text = "MyInventory"
+        Else
+            MyTitle.Text = "MyInventory :: " & Session.Item("sUserCOname").ToString
         End If
 
     End Sub

@@ -1,0 +1,59 @@
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/Site.Master" Inherits="MyInventory._Categories" Title="Categories" %>
+<asp:Content ContentPlaceHolderID="MainContent" runat="server">
+    <asp:Table ID="tblTitle" runat="server"><asp:TableRow><asp:TableCell>
+        <h2><asp:Label ID="lblTitle" runat="server" /></h2>
+    </asp:TableCell></asp:TableRow></asp:Table>
+    <asp:Table ID="tblDetail" runat="server"><asp:TableRow><asp:TableCell>
+        <asp:Button ID="btnAddNew" runat="server" Text="Add New Category" CausesValidation="false" />
+        <asp:Button ID="btnRefresh" runat="server" Text="Refresh" CausesValidation="false" />
+        <asp:Button ID="btnAbout" runat="server" Text="About" CausesValidation="false" PostBackUrl="~/Help.aspx" />
+    </asp:TableCell></asp:TableRow></asp:Table>
+    <p><asp:Label ID="lblMsg" runat="server" ForeColor="Green"><%= strMsg %></asp:Label>
+        <asp:Label ID="lblErrorMsg" runat="server" ForeColor="Red"><%= strErrorMsg %></asp:Label></p>
+    <asp:Panel ID="pnlForm" runat="server" Visible="false">
+        <asp:Table ID="Table1" runat="server">
+            <asp:TableRow><asp:TableCell>Name</asp:TableCell><asp:TableCell>
+                <asp:TextBox ID="txtCategoryName" runat="server" MaxLength="50" />
+                <asp:RequiredFieldValidator ID="rfvName" runat="server" ControlToValidate="txtCategoryName" ErrorMessage="The name is required." />
+            </asp:TableCell></asp:TableRow>
+            <asp:TableRow><asp:TableCell>Short description</asp:TableCell><asp:TableCell>
+                <asp:TextBox ID="txtShortDesc" runat="server" MaxLength="255" />
+                <asp:RequiredFieldValidator ID="rfvshortdesc" runat="server" ControlToValidate="txtShortDesc" ErrorMessage="The short description is required." />
+            </asp:TableCell></asp:TableRow>
+            <asp:TableRow><asp:TableCell>Description</asp:TableCell><asp:TableCell>
+                <asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" />
+                <asp:RequiredFieldValidator ID="rfvdescription" runat="server" ControlToValidate="txtDescription" ErrorMessage="The description is required." />
+            </asp:TableCell></asp:TableRow>
+            <asp:TableRow><asp:TableCell>Parent</asp:TableCell><asp:TableCell>
+                <asp:TextBox ID="txtParent" runat="server" />
+                <asp:RequiredFieldValidator ID="rfvsubof" runat="server" ControlToValidate="txtParent" ErrorMessage="Choose the parent." />
+                <asp:DropDownList ID="lstCategories" runat="server" AutoPostBack="true" OnSelectedIndexChanged="Selection_Change" />
+            </asp:TableCell></asp:TableRow>
+            <asp:TableRow><asp:TableCell>Image</asp:TableCell><asp:TableCell>
+                <asp:TextBox ID="txtImage" runat="server" MaxLength="160" />
+                <asp:Image ID="Image1" runat="server" ImageUrl="~/Images/button4.png" Height="64" /><br />
+                <asp:FileUpload ID="FileUpload1" runat="server" />
+                <asp:Button ID="btnUploadButton" runat="server" Text="Upload" CausesValidation="false" />
+                <asp:Label ID="UploadStatusLabel" runat="server" />
+            </asp:TableCell></asp:TableRow>
+            <asp:TableRow><asp:TableCell /><asp:TableCell>
+                <asp:Button ID="btnSave" runat="server" Text="Save" />
+            </asp:TableCell></asp:TableRow>
+        </asp:Table>
+    </asp:Panel>
+    <asp:Table ID="tblDetail2" runat="server"><asp:TableRow><asp:TableCell>
+        <asp:DataGrid ID="dgCategories" runat="server" DataKeyField="ID" AutoGenerateColumns="false" AllowPaging="true" PageSize="10" AllowSorting="true" CellPadding="4">
+            <Columns>
+                <asp:ButtonColumn ButtonType="PushButton" Text="Edit" CausesValidation="false" />
+                <asp:BoundColumn DataField="CategoryName" HeaderText="Name" SortExpression="CategoryName" />
+                <asp:BoundColumn DataField="shortdesc" HeaderText="Short description" SortExpression="shortdesc" />
+                <asp:BoundColumn DataField="description" HeaderText="Description" SortExpression="description" />
+                <asp:BoundColumn DataField="subof" HeaderText="Parent" SortExpression="subof" />
+                <asp:BoundColumn DataField="FeaturedImage" HeaderText="Image" SortExpression="FeaturedImage" />
+                <asp:ButtonColumn ButtonType="PushButton" Text="Delete" CausesValidation="false" />
+            </Columns>
+            <PagerStyle Mode="NumericPages" />
+        </asp:DataGrid>
+    </asp:TableCell></asp:TableRow></asp:Table>
+    <input type="hidden" id="htmlHiddenSortExpression" runat="server" />
+</asp:Content>

@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="MyInventory.Global_asax" %>

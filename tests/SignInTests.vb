@@ -34,8 +34,7 @@ Public Class SignInTests
         Dim browser As Browser = Browser.SignedIn("alice")
         browser.PostBack(browser.Link("Sign out"))
         Assert.Equal("MyInventory", browser.Title())
-        browser.Open("Categories.aspx")
-        Assert.EndsWith("/Default.aspx", browser.Url.AbsolutePath)
+        Assert.Contains(">Sign in</a>", browser.Page)
     End Sub
 
     <Fact>

@@ -62,8 +62,6 @@ Module SqlServerStandIn
                             Run(Encoding.Unicode.GetString(message, skip, message.Length - skip), New List(Of KeyValuePair(Of String, Object)), w, &HFD)
                         Case &H3 ' RPC
                             RunRpc(message, w)
-                        Case &H6 ' attention
-                            Done(w, &HFD, &H20, 0, 0)
                     End Select
                     Send(stream, reply.ToArray())
                 Loop
@@ -124,16 +122,11 @@ Module SqlServerStandIn
     Private Function ReadValue(ByVal r As BinaryReader) As Object
         Dim type As Byte = r.ReadByte()
         Select Case type
-            Case &H26, &H68 ' int, bit
+            Case &H26 ' int
                 r.ReadByte()
-                Select Case r.ReadByte()
-                    Case 0 : Return DBNull.Value
-                    Case 1 : Return CLng(r.ReadByte())
-                    Case 2 : Return CLng(r.ReadInt16())
-                    Case 4 : Return CLng(r.ReadInt32())
-                    Case Else : Return r.ReadInt64()
-                End Select
-            Case &HA7, &HAF, &HE7, &HEF ' varchar, char, nvarchar, nchar
+                If r.ReadByte() = 0 Then Return DBNull.Value
+                Return CLng(r.ReadInt32())
+            Case &HA7, &HE7 ' varchar, nvarchar
                 Dim maxLength As Integer = r.ReadUInt16()
                 r.ReadBytes(5)
                 Dim bytes As Byte() = Nothing
@@ -153,7 +146,7 @@ Module SqlServerStandIn
                     If length <> &HFFFF Then bytes = r.ReadBytes(length)
                 End If
                 If bytes Is Nothing Then Return DBNull.Value
-                Return If(type >= &HE7, Encoding.Unicode, Ansi).GetString(bytes)
+                Return If(type = &HE7, Encoding.Unicode, Ansi).GetString(bytes)
             Case Else
                 Throw New NotSupportedException("The stand-in takes no parameter of type 0x" & type.ToString("X2") & ".")
         End Select
@@ -188,7 +181,7 @@ Module SqlServerStandIn
         End SyncLock
     End Sub
 
-    ' COLMETADATA and ROW tokens: integers as int, reals as float, the rest as nvarchar(max).
+    ' COLMETADATA and ROW tokens: integers as int, the rest as nvarchar(max).
     Private Sub WriteResult(ByVal w As BinaryWriter, ByVal reader As SqliteDataReader, ByVal rows As List(Of Object()))
         Dim types(reader.FieldCount - 1) As Byte
         w.Write(CByte(&H81))
@@ -196,7 +189,7 @@ Module SqlServerStandIn
         For i As Integer = 0 To reader.FieldCount - 1
             Dim column As Integer = i
             Dim sample As Object = rows.Select(Function(row) row(column)).FirstOrDefault(Function(v) Not IsDBNull(v))
-            types(i) = If(TypeOf sample Is Long, &H26, If(TypeOf sample Is Double, &H6D, &HE7))
+            types(i) = If(TypeOf sample Is Long, &H26, &HE7)
             w.Write(0UI)
             w.Write(CUShort(1))
             w.Write(types(i))
@@ -204,7 +197,7 @@ Module SqlServerStandIn
                 w.Write(UShort.MaxValue)
                 w.Write(Collation)
             Else
-                w.Write(CByte(If(types(i) = &H26, 4, 8)))
+                w.Write(CByte(4))
             End If
             w.Write(BVarChar(reader.GetName(i)))
         Next
@@ -225,12 +218,9 @@ Module SqlServerStandIn
                     End If
                 ElseIf IsDBNull(row(i)) Then
                     w.Write(CByte(0))
-                ElseIf types(i) = &H26 Then
+                Else
                     w.Write(CByte(4))
                     w.Write(Convert.ToInt32(row(i)))
-                Else
-                    w.Write(CByte(8))
-                    w.Write(Convert.ToDouble(row(i)))
                 End If
             Next
         Next

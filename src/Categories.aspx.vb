@@ -54,12 +54,12 @@ Public Class _Categories
 
         Dim cmdbtn As Button = CType(e.CommandSource, Button)
         If cmdbtn.Text = "Edit" Then
-            ' Set values into ControlBox for user to change
+            ' Set values into ControlBox for user to change; an empty cell holds &nbsp;
             txtCategoryName.Text = e.Item.Cells(1).Text
             txtShortDesc.Text = e.Item.Cells(2).Text
-            txtDescription.Text = e.Item.Cells(3).Text
+            txtDescription.Text = If(e.Item.Cells(3).Text = "&nbsp;", "", e.Item.Cells(3).Text)
             txtParent.Text = e.Item.Cells(4).Text
-            txtImage.Text = e.Item.Cells(5).Text
+            txtImage.Text = If(e.Item.Cells(5).Text = "&nbsp;", "", e.Item.Cells(5).Text)
             Dim strFilePath As String = "uploads/" & Session("sUserName").ToString.ToLower & "/Categories/" & txtImage.Text
 
             If txtImage.Text.Length = 0 Then
@@ -70,8 +70,9 @@ Public Class _Categories
 
             ' set visible true
             pnlForm.Visible = True
-            ' remember the row being edited for saving
+            ' remember the row being edited, and its category for saving
             dgCategories.SelectedIndex = e.Item.ItemIndex
+            ViewState("EditID") = dgCategories.DataKeys(e.Item.ItemIndex)
         Else
             DeleteItem(dgCategories.DataKeys(e.Item.ItemIndex).ToString)
         End If
@@ -151,6 +152,8 @@ Public Class _Categories
             myConnection.Open()
             myCommand.ExecuteNonQuery()
             Cache.Remove(CategoriesCacheKey())
+            ' Step back a page when the deleted row was the only one on the last page
+            If dgCategories.Items.Count = 1 AndAlso dgCategories.CurrentPageIndex > 0 Then dgCategories.CurrentPageIndex -= 1
             BindCategoriesGrid()
             strMsg = "Category successfully deleted from the database."
             pnlForm.Visible = False
@@ -183,7 +186,8 @@ Public Class _Categories
             dvCategories = CreateDataSet.Tables(0).DefaultView
             Cache(CategoriesCacheKey()) = dvCategories
         End If
-        dvCategories.Sort = htmlHiddenSortExpression.Value
+        ' Sort a view of this request's own, as the cached one is shared
+        dvCategories = New DataView(dvCategories.Table, "", htmlHiddenSortExpression.Value, DataViewRowState.CurrentRows)
     End Sub
 
     Private Sub SaveItem()
@@ -203,25 +207,25 @@ Public Class _Categories
         Dim myConnection As New SqlConnection(SQL_CONNECTION_STRING)
         Dim myCommand As New SqlCommand(strSQL, myConnection)
 
-        Dim params As SqlParameterCollection = myCommand.Parameters
-
-        If btnSave.CommandArgument <> "Add" Then
-            If CInt(dgCategories.DataKeys(dgCategories.SelectedIndex)) > 0 Then
-                params.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = dgCategories.DataKeys(dgCategories.SelectedIndex).ToString
-            Else
-                params.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = 0
-            End If
-        End If
-
-        params.Add(New SqlParameter("@CompanyID", SqlDbType.VarChar, 50)).Value = Session("UIDuserCO")
-        params.Add(New SqlParameter("@CategoryName", SqlDbType.VarChar, 50)).Value = txtCategoryName.Text
-        params.Add(New SqlParameter("@shortdesc", SqlDbType.VarChar, 255)).Value = txtShortDesc.Text
-        params.Add(New SqlParameter("@description", SqlDbType.VarChar, 9192)).Value = txtDescription.Text
-        params.Add(New SqlParameter("@Parent", SqlDbType.Int)).Value = CInt(txtParent.Text)
-        params.Add(New SqlParameter("@FeaturedImage", SqlDbType.VarChar, 160)).Value = txtImage.Text
-        params = Nothing
-
         Try
+            Dim params As SqlParameterCollection = myCommand.Parameters
+
+            If btnSave.CommandArgument <> "Add" Then
+                If CInt(ViewState("EditID")) > 0 Then
+                    params.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = ViewState("EditID").ToString
+                Else
+                    params.Add(New SqlParameter("@ID", SqlDbType.Int)).Value = 0
+                End If
+            End If
+
+            params.Add(New SqlParameter("@CompanyID", SqlDbType.VarChar, 50)).Value = Session("UIDuserCO")
+            params.Add(New SqlParameter("@CategoryName", SqlDbType.VarChar, 50)).Value = txtCategoryName.Text
+            params.Add(New SqlParameter("@shortdesc", SqlDbType.VarChar, 255)).Value = txtShortDesc.Text
+            params.Add(New SqlParameter("@description", SqlDbType.VarChar, 9192)).Value = txtDescription.Text
+            params.Add(New SqlParameter("@Parent", SqlDbType.Int)).Value = CInt(txtParent.Text)
+            params.Add(New SqlParameter("@FeaturedImage", SqlDbType.VarChar, 160)).Value = txtImage.Text
+            params = Nothing
+
             myConnection.Open()
             myCommand.ExecuteNonQuery()
             Cache.Remove(CategoriesCacheKey())

@@ -22,6 +22,7 @@ Partial Public Class _Departments
 
     ' Page Load event
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If IsNothing(Session("UIDuserID")) Then Response.Redirect("../Default.aspx")
         ' Only the first request binds here. Postbacks rebind from the handlers that change data,
         ' sort or page.
         If Not Page.IsPostBack Then
@@ -80,12 +81,13 @@ Partial Public Class _Departments
             If btnState.Text = "Edit" Then
                 ' Editing items at the itemindex equal to e.Item.ItemIndex
                 dgDepartments.SelectedIndex = e.Item.ItemIndex
-                ' SaveItem takes the update key from the SelectedIndex set just above. Cells 1 to
-                ' 4 must follow the grid's column order: name, short description, description and
-                ' parent.
+                ' SaveItem takes the update key kept here, which a later sort or page leaves as it
+                ' is. Cells 1 to 4 must follow the grid's column order: name, short description,
+                ' description and parent. An empty cell holds &nbsp;.
+                ViewState("EditID") = dgDepartments.DataKeys(e.Item.ItemIndex)
                 txtDepartmentName.Text = e.Item.Cells(1).Text
                 txtShortDesc.Text = e.Item.Cells(2).Text
-                TxtDescription.Text = e.Item.Cells(3).Text
+                TxtDescription.Text = If(e.Item.Cells(3).Text = "&nbsp;", "", e.Item.Cells(3).Text)
                 txtParent.Text = e.Item.Cells(4).Text
                 pnlForm.Visible = True
             Else
@@ -162,6 +164,8 @@ Partial Public Class _Departments
             ' Remove the Cache Data
             Cache.Remove(DepartmentsCacheKey())
 
+            ' Step back a page when the deleted row was the only one on the last page
+            If dgDepartments.Items.Count = 1 AndAlso dgDepartments.CurrentPageIndex > 0 Then dgDepartments.CurrentPageIndex -= 1
             ' Rebind the DataGrid
             BindDepartmentsGrid()
 
@@ -199,8 +203,9 @@ Partial Public Class _Departments
             Cache(strCacheKey) = dvDepartments
         End If
 
-        ' Set the sort column and sort order
-        dvDepartments.Sort = htmlHiddenSortExpression.Value
+        ' Set the sort column and sort order, on a view of this request's own as the cached one
+        ' is shared
+        dvDepartments = New DataView(dvDepartments.Table, "", htmlHiddenSortExpression.Value, DataViewRowState.CurrentRows)
         ' Fill in the dropdownlist with the departments and add the root department
         lstDepartments.Items.Clear()
         ' Root carries the value 0, so a parent number of 0 means a top-level department.
@@ -233,21 +238,22 @@ Partial Public Class _Departments
         ' Create the objects needed to execute the SQL insert/update statement
         Dim objConnection As New SqlConnection(SQL_CONNECTION_STRING)
         Dim objCommand As New SqlCommand(strSQL, objConnection)
-        With objCommand.Parameters
-            If btnSave.CommandArgument <> "Add" Then
-                ' Only updates need @ID, taken from the row chosen by Edit.
-                .Add(New SqlParameter("@ID", SqlDbType.Int)).Value = CInt(dgDepartments.DataKeys(dgDepartments.SelectedIndex).ToString)
-            End If
-            ' Inserts are tied to the signed-in user's company, and updates only match rows of
-            ' that company.
-            .Add(New SqlParameter("@CompanyID", SqlDbType.VarChar, 50)).Value = Session("UIDuserCO")
-            .Add(New SqlParameter("@DepartmentName", SqlDbType.NVarChar, 50)).Value = Me.txtDepartmentName.Text
-            .Add(New SqlParameter("@shortdesc", SqlDbType.NVarChar, 255)).Value = Me.txtShortDesc.Text
-            .Add(New SqlParameter("@description", SqlDbType.NVarChar, 9192)).Value = Me.TxtDescription.Text
-            ' txtParent must hold a whole number for this conversion; 0 means Root.
-            .Add(New SqlParameter("@Parent", SqlDbType.Int)).Value = CInt(Me.txtParent.Text)
-        End With
         Try
+            With objCommand.Parameters
+                If btnSave.CommandArgument <> "Add" Then
+                    ' Only updates need @ID, that of the row chosen by Edit.
+                    .Add(New SqlParameter("@ID", SqlDbType.Int)).Value = CInt(ViewState("EditID"))
+                End If
+                ' Inserts are tied to the signed-in user's company, and updates only match rows of
+                ' that company.
+                .Add(New SqlParameter("@CompanyID", SqlDbType.VarChar, 50)).Value = Session("UIDuserCO")
+                .Add(New SqlParameter("@DepartmentName", SqlDbType.NVarChar, 50)).Value = Me.txtDepartmentName.Text
+                .Add(New SqlParameter("@shortdesc", SqlDbType.NVarChar, 255)).Value = Me.txtShortDesc.Text
+                .Add(New SqlParameter("@description", SqlDbType.NVarChar, 9192)).Value = Me.TxtDescription.Text
+                ' txtParent must hold a whole number for this conversion, else the save is refused
+                ' below; 0 means Root.
+                .Add(New SqlParameter("@Parent", SqlDbType.Int)).Value = CInt(Me.txtParent.Text)
+            End With
             ' Open the connection and execute the Command
             objConnection.Open()
             ' The cache is cleared only after a successful write, so a failed save leaves the

@@ -92,13 +92,16 @@ Public Class Site
         cmd.CommandType = CommandType.Text
         cmd.Parameters.AddWithValue("@UserName", sUserName)
         cmd.Connection = conn
-        conn.Open()
-        dr = cmd.ExecuteReader
-        Do While (dr.Read)
-            ' If no row matches, the ID stays "" and is still passed to RecordUserVisit.
-            sUserID = dr(0).ToString.ToUpper
-        Loop
-        conn.Close()
+        Try
+            conn.Open()
+            dr = cmd.ExecuteReader
+            Do While (dr.Read)
+                ' If no row matches, the ID stays "" and is still passed to RecordUserVisit.
+                sUserID = dr(0).ToString.ToUpper
+            Loop
+        Finally
+            conn.Close()
+        End Try
 
         'Update Logging Counters
         RecordUserVisit(sUserID)
@@ -146,18 +149,21 @@ Public Class Site
         cmd.CommandType = CommandType.Text
         cmd.Parameters.AddWithValue("@UserId", sUserID)
         cmd.Connection = conn
-        conn.Open()
-        dr = cmd.ExecuteReader
+        Try
+            conn.Open()
+            dr = cmd.ExecuteReader
 
-        Do While (dr.Read)
-            bIsEmailVerified = dr(0)
-            ' A NULL DefaultCompanyID becomes "", which sends the user to choose a company.
-            sUserCOid = dr(1).ToString.Trim
-            sAccessLevel = dr(2).ToString.Trim
-        Loop
-        dr.Close()
-        dr = Nothing
-        conn.Close()
+            Do While (dr.Read)
+                bIsEmailVerified = dr(0)
+                ' A NULL DefaultCompanyID becomes "", which sends the user to choose a company.
+                sUserCOid = dr(1).ToString.Trim
+                sAccessLevel = dr(2).ToString.Trim
+            Loop
+            dr.Close()
+            dr = Nothing
+        Finally
+            conn.Close()
+        End Try
 
 
         'CHECK THE HC user asset
@@ -188,13 +194,16 @@ Public Class Site
         cmd.CommandType = CommandType.Text
         cmd.Parameters.AddWithValue("@ID", sUserCOid.ToLower)
         cmd.Connection = conn
-        conn.Open()
-        dr = cmd.ExecuteReader
-        Do While (dr.Read)
-            ' An unknown ID returns "", which leaves the title with an empty company name.
-            sUserCOname = dr(0).ToString.Trim.ToUpper
-        Loop
-        conn.Close()
+        Try
+            conn.Open()
+            dr = cmd.ExecuteReader
+            Do While (dr.Read)
+                ' An unknown ID returns "", which leaves the title with an empty company name.
+                sUserCOname = dr(0).ToString.Trim.ToUpper
+            Loop
+        Finally
+            conn.Close()
+        End Try
 
         Return sUserCOname
     End Function

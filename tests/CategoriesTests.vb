@@ -44,6 +44,9 @@ Public Class CategoriesTests
         browser.Click("btnSave", New Dictionary(Of String, String) From {{browser.Name("txtShortDesc"), "Heavy"}})
         Assert.Contains("The name is required.", browser.Page)
         Assert.DoesNotContain("successfully saved", browser.Page)
+        browser.Click("btnSave", New Dictionary(Of String, String) From {
+            {browser.Name("txtCategoryName"), "Anvils"}, {browser.Name("txtShortDesc"), "Heavy"}, {browser.Name("txtDescription"), "For the smith"}, {browser.Name("txtParent"), "one"}})
+        Assert.Contains("Database error! Category not saved to the database.", browser.Page)
 
         browser.PostBack(browser.Name("lstCategories"), New Dictionary(Of String, String) From {{browser.Name("lstCategories"), "1"}})
         Assert.Equal("1", browser.Value("txtParent"))
@@ -59,6 +62,8 @@ Public Class CategoriesTests
         Dim browser As Browser = Categories("alice")
         browser.Click(browser.RowButton("Power Tools", "Edit"))
         Assert.Equal("Tools with a motor", browser.Value("txtShortDesc"))
+        Assert.Equal("", browser.Value("txtImage"))
+        browser.PostBack(browser.Link("Description"))
         browser.Click("btnSave", New Dictionary(Of String, String) From {{browser.Name("txtShortDesc"), "Corded and cordless"}})
         Assert.Contains("Category successfully saved to the database.", browser.Page)
         Assert.Equal("Corded and cordless", CStr(Site.Scalar("SELECT shortdesc FROM Categories WHERE ID = 2")))

@@ -14,6 +14,9 @@ Public Class DepartmentsTests
 
     <Fact>
     Public Sub GridListsTheCompanysDepartmentsForEveryCompany()
+        Dim anonymous As New Browser()
+        anonymous.Open("Departments.aspx")
+        Assert.EndsWith("/Default.aspx", anonymous.Url.AbsolutePath)
         Dim alice As Browser = Departments("alice")
         Dim bob As Browser = Departments("bob")
         Assert.Contains("Sales", alice.Column(1))
@@ -55,16 +58,19 @@ Public Class DepartmentsTests
             {browser.Name("txtDepartmentName"), "Refused"}, {browser.Name("txtShortDesc"), "x"}, {browser.Name("TxtDescription"), "x"}, {browser.Name("txtParent"), "0"}})
         Assert.Contains("Database error! Department not saved to the database. Error message: ", browser.Page)
         Assert.Contains("refused by a trigger", browser.Page)
+        browser.Click("btnSave", New Dictionary(Of String, String) From {{browser.Name("txtParent"), "one"}})
+        Assert.Contains("Database error! Department not saved to the database.", browser.Page)
     End Sub
 
     <Fact>
     Public Sub EditAndSave()
-        Dim browser As Browser = Departments("alice")
-        browser.Click(browser.RowButton("Shipping", "Edit"))
-        Assert.Equal("Packing and dispatch", browser.Value("TxtDescription"))
-        browser.Click("btnSave", New Dictionary(Of String, String) From {{browser.Name("TxtDescription"), "Packing, labels and dispatch"}})
+        Dim browser As Browser = Departments("bob")
+        browser.Click(browser.RowButton("Purchasing", "Edit"))
+        Assert.Equal("Orders from suppliers", browser.Value("TxtDescription"))
+        browser.PostBack(browser.Link("Name"))
+        browser.Click("btnSave", New Dictionary(Of String, String) From {{browser.Name("TxtDescription"), "Orders and returns"}})
         Assert.Contains("Department successfully saved to the database.", browser.Page)
-        Assert.Equal("Packing, labels and dispatch", CStr(Site.Scalar("SELECT description FROM Departments WHERE ID = 3")))
+        Assert.Equal("Orders and returns", CStr(Site.Scalar("SELECT description FROM Departments WHERE ID = 4")))
     End Sub
 
     <Fact>

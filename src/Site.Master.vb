@@ -25,8 +25,6 @@ Public Class Site
         Dim strUri As String = ""
         Dim sUserID As String = ""
         Dim sUserName As String = ""
-        Dim strNavTree As String = ""
-        Dim strFooter As String = ""
 
         'CHECK THE SERVER URL
         If IsNothing(Session.Item("HTTP_HOST")) Then
@@ -57,8 +55,6 @@ Public Class Site
                 If Me.Session("UIDuserCO") = "" Then
                     Response.Redirect("~/Companies/Companies.aspx")
                 End If
-            Else
-
             End If
         Else
             ' Signing out clears every identity key, so the next sign-in reloads them from the
@@ -160,7 +156,6 @@ Public Class Site
                 sAccessLevel = dr(2).ToString.Trim
             Loop
             dr.Close()
-            dr = Nothing
         Finally
             conn.Close()
         End Try
@@ -213,8 +208,6 @@ Public Class Site
         'order them alphabetically and
         'return the first active company
         Dim sqlstrg As String = "SELECT ID, CompanyName FROM [Companies] WHERE  [IsActive] = 1 AND  [USERID] = @UserId"
-        Dim conn As New SqlConnection(SQL_CONNECTION_STRING)
-        Dim cmd As New SqlCommand(sqlstrg, conn)
         Dim bCompanyActive As Boolean = False
 
         ' Cleared first so that with no active company both values stay Nothing.
@@ -222,22 +215,22 @@ Public Class Site
         Me.Session.Item("sUserCOname") = Nothing
 
         'EVALUATE
-        Using conn1 As New SqlConnection(SQL_CONNECTION_STRING)
-            Dim cmd1 As New SqlCommand(sqlstrg, conn1)
+        Using conn As New SqlConnection(SQL_CONNECTION_STRING)
+            Dim cmd As New SqlCommand(sqlstrg, conn)
             ' Needs UIDuserID already in Session; if it is Nothing, ToString throws.
-            cmd1.Parameters.AddWithValue("@UserId", Me.Session("UIDuserID").ToString)
-            Dim dr1 As SqlDataReader
-            conn1.Open()
+            cmd.Parameters.AddWithValue("@UserId", Me.Session("UIDuserID").ToString)
+            Dim dr As SqlDataReader
+            conn.Open()
 
             'CHECK THE HC user asset
-            dr1 = cmd1.ExecuteReader
-            Do While (dr1.Read)
+            dr = cmd.ExecuteReader
+            Do While (dr.Read)
                 ' Each row overwrites the last, so the last row read is the one kept.
-                Me.Session.Item("UIDuserCO") = String.Format("{0}", dr1(0))
-                Me.Session.Item("sUserCOname") = String.Format("{0}", dr1(1))
+                Me.Session.Item("UIDuserCO") = String.Format("{0}", dr(0))
+                Me.Session.Item("sUserCOname") = String.Format("{0}", dr(1))
                 bCompanyActive = True
             Loop
-            dr1.Close()
+            dr.Close()
         End Using
 
         'MUST ENFORCE ALL TIMES AT LEAST ONE ACTIVE COMPANY PER ACCOUNT

@@ -10,7 +10,6 @@ Public Class _Categories
     Public strMsg As String = ""
     Public strErrorMsg As String = ""
     Private dvCategories As DataView
-    Private myCategories As New Hashtable
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If IsNothing(Session("UIDuserID")) Then Response.Redirect("../Default.aspx")
@@ -139,7 +138,7 @@ Public Class _Categories
 
     Sub Selection_Change(ByVal sender As Object, ByVal e As EventArgs)
         'Handle the event for the Parent box
-        txtParent.Text = lstCategories.Items(lstCategories.SelectedIndex).Value.ToString
+        txtParent.Text = lstCategories.Items(lstCategories.SelectedIndex).Value
     End Sub
 
     Private Sub DeleteItem(ByVal strCategoryID As String)
@@ -224,7 +223,6 @@ Public Class _Categories
             params.Add(New SqlParameter("@description", SqlDbType.VarChar, 9192)).Value = txtDescription.Text
             params.Add(New SqlParameter("@Parent", SqlDbType.Int)).Value = CInt(txtParent.Text)
             params.Add(New SqlParameter("@FeaturedImage", SqlDbType.VarChar, 160)).Value = txtImage.Text
-            params = Nothing
 
             myConnection.Open()
             myCommand.ExecuteNonQuery()

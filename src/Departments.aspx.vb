@@ -212,7 +212,7 @@ Partial Public Class _Departments
         lstDepartments.Items.Insert(0, New ListItem("Root", "0"))
         For Each row As DataRow In dvDepartments.Table.Rows
             ' Each item carries its department's ID, which Selection_Change stores as the parent ID.
-            lstDepartments.Items.Add(New ListItem(CStr(row("DepartmentName")), row("ID").ToString))
+            lstDepartments.Items.Add(New ListItem(row("DepartmentName"), row("ID").ToString))
         Next
 
     End Sub
